@@ -70,31 +70,24 @@ Public Module TestSupport
     End Function
 
     ''' <summary>
-    ''' Runs an action that may open message boxes; each is answered with its default button and
-    ''' its text returned, so a test reads what a user would have been told.
+    ''' Runs an action that may open modal windows; each is closed as a user would and named in
+    ''' the result: a message box by its text, any other dialog by its form name.
     ''' </summary>
-    Public Function AnswerMessageBoxes(oAction As Action) As List(Of String)
+    Public Function AnswerDialogs(oAction As Action) As List(Of String)
         Dim lstSeen As New List(Of String)
         Using tmr As New Timer() With {.Interval = 50}
             AddHandler tmr.Tick,
                 Sub()
-                    For Each frm As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                        If frm.GetType().Name = "MessageBoxForm" Then
-                            lstSeen.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm)))
-                            frm.Close()
-                        End If
+                    For Each frm As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                        Dim oText As FieldInfo = frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                        lstSeen.Add(If(oText Is Nothing, frm.Name, CStr(oText.GetValue(frm))))
+                        frm.Close()
                     Next
                 End Sub
             tmr.Start()
             oAction()
         End Using
         Return lstSeen
-    End Function
-
-    Public Function ExportDocument() As Xml.XmlDocument
-        Dim oDoc As New Xml.XmlDocument()
-        oDoc.Load(Path.Combine(DataFolder(), "BoxScore_Export.xml"))
-        Return oDoc
     End Function
 
 End Module
