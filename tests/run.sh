@@ -9,7 +9,7 @@ stubs/oasis/start.sh
 dotnet build -nologo -v q tests/EldaNix.Tests.vbproj
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 set +e
-MONO_IOMAP=all LD_PRELOAD=$PWD/stubs/kernel32/bin/libkernel32.so xvfb-run -a \
+MONO_IOMAP=all LD_PRELOAD=$PWD/stubs/kernel32/bin/libkernel32.so timeout 1200 xvfb-run -a \
   mono "$RUNNER" tests/bin/Debug/net48/EldaNix.Tests.dll -noshadow 2>&1 | tee tests/bin/last-run.txt
 RC=${PIPESTATUS[0]}
 set -e

@@ -14,6 +14,8 @@ Module Server
     Private ReadOnly DataFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
     Private ReadOnly Tokens As New Dictionary(Of String, Date)
     Private ReadOnly TokenLifetime As TimeSpan = TimeSpan.FromHours(1)
+    ' Dates in the data files stay the text they are, so they are compared and sent as written.
+    Private ReadOnly AsWritten As New JsonSerializerSettings With {.DateParseHandling = DateParseHandling.None}
 
     Sub Main(args As String())
         Dim sPrefix As String = If(args.Length > 0, args(0), "https://*:443/")
@@ -131,7 +133,7 @@ Module Server
             Send(ctx, 200, ErrorBody(404, "Not Found", "Unknown game " & sGameId, ctx))
             Return
         End If
-        Dim oData As JObject = JObject.Parse(File.ReadAllText(sFile))
+        Dim oData As JObject = JsonConvert.DeserializeObject(Of JObject)(File.ReadAllText(sFile), AsWritten)
         If bRosters Then
             ' A roster is each team's players with who they are, not how they played.
             For Each sSide As String In {"homeTeam", "awayTeam"}
@@ -165,7 +167,7 @@ Module Server
     End Function
 
     Private Function ReadData(sName As String) As JArray
-        Return JArray.Parse(File.ReadAllText(Path.Combine(DataFolder, sName)))
+        Return JsonConvert.DeserializeObject(Of JArray)(File.ReadAllText(Path.Combine(DataFolder, sName)), AsWritten)
     End Function
 
     Private Function Base64Url(sText As String) As String
