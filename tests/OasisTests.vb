@@ -69,6 +69,11 @@ Public Class OasisTests
         Assert.NotEqual(ForgedToken, oAPI.AuthToken)
     End Sub
 
+    ''' <summary>A click in the dialog; what it tells the user comes back.</summary>
+    Private Shared Function Click(dia As diaSettings, sHandler As String) As List(Of String)
+        Return AnswerDialogs(Sub() CallPrivate(dia, sHandler, dia, EventArgs.Empty))
+    End Function
+
     <Fact>
     Public Sub SettingsDialog_LoginLeaguesGamesPickAndOK()
         Dim oSettings As New clsProgramSettings With {.Username = StubUser, .Password = StubPassword, .PollIntervalSeconds = 7200}
@@ -78,21 +83,21 @@ Public Class OasisTests
         Assert.Equal(StubUser, dia.txtUsername.Text)
         Assert.Equal("PROD: No token", dia.lblTokenStatus.Text)
 
-        CallPrivate(dia, "btnLogin_Click", dia.btnLogin, EventArgs.Empty)
+        Assert.Empty(Click(dia, "btnLogin_Click"))
         Assert.StartsWith("PROD: Token OK", dia.lblTokenStatus.Text)
 
-        CallPrivate(dia, "btnLoadLeagues_Click", dia.btnLoadLeagues, EventArgs.Empty)
+        Assert.Empty(Click(dia, "btnLoadLeagues_Click"))
         Assert.Equal({"NBL - National Basketball League (NBL)", "WCL - Western Conference League"}, dia.cboLeagues.Items.Cast(Of String)())
         Assert.Equal(0, dia.cboLeagues.SelectedIndex)
 
         dia.dtpFrom.Value = New Date(2026, 12, 14)
         dia.dtpTo.Value = New Date(2026, 12, 16)
-        CallPrivate(dia, "btnLoadGames_Click", dia.btnLoadGames, EventArgs.Empty)
+        Assert.Empty(Click(dia, "btnLoadGames_Click"))
         Assert.Equal({"1001", "1003", "1002"}, dia.lstGames.Items.Cast(Of String)().Select(Function(s) s.Substring(1, 4)))
 
         dia.lstGames.SelectedIndex = 1
         Assert.Equal("1003", dia.txtGameId.Text)
-        CallPrivate(dia, "OK_Button_Click", dia.OK_Button, EventArgs.Empty)
+        Assert.Empty(Click(dia, "OK_Button_Click"))
         Assert.Equal(DialogResult.OK, dia.DialogResult)
         Assert.Equal({"NBL", "National Basketball League", "1003", dia.lstGames.Items(1).ToString(), "3600"},
                      {oSettings.LeagueCode, oSettings.LeagueName, oSettings.GameId, oSettings.GameDescription, oSettings.PollIntervalSeconds.ToString()})
@@ -105,32 +110,31 @@ Public Class OasisTests
         Dim dia As New diaSettings With {.Settings = oSettings}
         CallPrivate(dia, "diaSettings_Load", dia, EventArgs.Empty)
         Assert.Equal(1D, dia.nudPollInterval.Value)
-        Dim Click As Func(Of String, List(Of String)) = Function(sHandler) AnswerDialogs(Sub() CallPrivate(dia, sHandler, dia, EventArgs.Empty))
 
-        Assert.Equal({"Select a League first (Load Leagues)."}, Click("btnLoadGames_Click"))
+        Assert.Equal({"Select a League first (Load Leagues)."}, Click(dia, "btnLoadGames_Click"))
 
         oSettings.LeagueCode = "XYZ"
         dia = New diaSettings With {.Settings = oSettings}
         CallPrivate(dia, "diaSettings_Load", dia, EventArgs.Empty)
         dia.dtpFrom.Value = New Date(2026, 12, 15)
         dia.dtpTo.Value = New Date(2026, 12, 14)
-        Assert.Equal({"'To' date must be on or after the 'From' date."}, Click("btnLoadGames_Click"))
+        Assert.Equal({"'To' date must be on or after the 'From' date."}, Click(dia, "btnLoadGames_Click"))
         dia.dtpTo.Value = New Date(2026, 12, 16)
-        Assert.Equal({"Games: meta.code=404 Not Found Not Found - Unknown league XYZ"}, Click("btnLoadGames_Click"))
+        Assert.Equal({"Games: meta.code=404 Not Found Not Found - Unknown league XYZ"}, Click(dia, "btnLoadGames_Click"))
 
-        CallPrivate(dia, "btnLoadLeagues_Click", dia.btnLoadLeagues, EventArgs.Empty)
+        Assert.Empty(Click(dia, "btnLoadLeagues_Click"))
         dia.dtpFrom.Value = New Date(2020, 1, 1)
         dia.dtpTo.Value = New Date(2020, 1, 2)
-        Assert.Equal({"No games found for league NBL between 2020-01-01 and 2020-01-02."}, Click("btnLoadGames_Click"))
+        Assert.Equal({"No games found for league NBL between 2020-01-01 and 2020-01-02."}, Click(dia, "btnLoadGames_Click"))
         Assert.Empty(dia.lstGames.Items)
 
         dia.txtPassword.Text = "wrong"
-        Assert.Equal({"Login failed: Login failed (401 Unauthorized) - check Username / Password"}, Click("btnLogin_Click"))
+        Assert.Equal({"Login failed: Login failed (401 Unauthorized) - check Username / Password"}, Click(dia, "btnLogin_Click"))
         dia.txtUsername.Text = " "
-        Assert.Equal({"Enter the Oasis Username."}, Click("OK_Button_Click"))
+        Assert.Equal({"Enter the Oasis Username."}, Click(dia, "OK_Button_Click"))
         dia.txtUsername.Text = StubUser
         dia.txtGameId.Text = ""
-        Assert.Equal({"Select a game or enter a Game ID."}, Click("OK_Button_Click"))
+        Assert.Equal({"Select a game or enter a Game ID."}, Click(dia, "OK_Button_Click"))
         Assert.NotEqual(DialogResult.OK, dia.DialogResult)
         Assert.Equal({"1002", "XYZ", StubPassword}, {oSettings.GameId, oSettings.LeagueCode, oSettings.Password})
     End Sub

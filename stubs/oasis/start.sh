@@ -13,7 +13,7 @@ dotnet build -nologo -v q OasisStub.vbproj -o bin/server
 
 if [ ! -f "$CERTS/server.pem" ]; then
   mkdir -p "$CERTS"
-  openssl req -x509 -newkey rsa:2048 -nodes -days 30 -subj "/CN=Oasis stand-in CA" \
+  openssl req -x509 -newkey rsa:2048 -nodes -days 30 -subj "/CN=Oasis stand-in CA $(date +%s)" \
     -keyout "$CERTS/ca.key" -out "$CERTS/ca.pem" 2>/dev/null
   openssl req -newkey rsa:2048 -nodes -subj "/CN=api.statsfeed.example" \
     -keyout "$CERTS/server.key" -out "$CERTS/server.csr" 2>/dev/null
