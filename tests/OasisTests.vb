@@ -135,7 +135,8 @@ Public Class OasisTests
         dia.txtUsername.Text = StubUser
         dia.txtGameId.Text = ""
         Assert.Equal({"Select a game or enter a Game ID."}, Click(dia, "OK_Button_Click"))
-        Assert.NotEqual(DialogResult.OK, dia.DialogResult)
+        Assert.Empty(Click(dia, "Cancel_Button_Click"))
+        Assert.Equal(DialogResult.Cancel, dia.DialogResult)
         Assert.Equal({"1002", "XYZ", StubPassword}, {oSettings.GameId, oSettings.LeagueCode, oSettings.Password})
     End Sub
 
@@ -175,6 +176,8 @@ Public Class OasisTests
         WriteProgramSettings(New clsProgramSettings With {.Username = StubUser, .Password = StubPassword, .GameId = "1002"})
         Dim frm As frmMain = MainFormBehindCheck()
         CallPrivate(frm, "frmMain_Shown", frm, EventArgs.Empty)
+        Assert.Contains("Data folder: " & Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), LogText(frm))
+        Assert.Contains("Export file : ", LogText(frm))
         Assert.Contains("Token missing or expired - logging in", LogText(frm))
         Assert.False(String.IsNullOrEmpty(ReadProgramSettings().AuthToken))
         Assert.Contains("Token OK", frm.lblEnvInfo.Text)
