@@ -25,7 +25,9 @@ Public Class ExportTests
     Public Sub ManualFileTest_ExportsTranslatedXmlOncePerChange()
         Dim frm As frmMain = NewForm()
         Dim sExport As String = Path.Combine(sExportFolder, "BoxScore_Export.xml")
-        Assert.True(Parse(frm, sJSON))
+        Dim sFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BoxScore.json")
+        Assert.Equal({"Open BoxScore JSON sample"}, AnswerDialogs(Sub() CallPrivate(frm, "btnManualLoadTest_Click", frm.btnManualLoadTest, EventArgs.Empty), sFile))
+        Assert.Contains("Manual file test: " & sFile, LogText(frm))
 
         Dim oDoc As New Xml.XmlDocument()
         oDoc.Load(sExport)

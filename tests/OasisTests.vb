@@ -183,7 +183,7 @@ Public Class OasisTests
         Assert.Contains("Token OK", frm.lblEnvInfo.Text)
 
         frm.glob_ProgramSettings.Username = ""
-        Assert.Equal({"diaSettings"}, AnswerDialogs(Sub() CallPrivate(frm, "frmMain_Shown", frm, EventArgs.Empty)))
+        Assert.Equal({"MELTANIA Oasis - Settings"}, AnswerDialogs(Sub() CallPrivate(frm, "frmMain_Shown", frm, EventArgs.Empty)))
     End Sub
 
 End Class

@@ -70,24 +70,37 @@ Public Module TestSupport
     End Function
 
     ''' <summary>
-    ''' Runs an action that may open modal windows; each is closed as a user would and named in
-    ''' the result: a message box by its text, any other dialog by its form name.
+    ''' Runs an action that may open modal windows and answers each as a user would: a file dialog
+    ''' gets sFileToOpen typed in and Open pressed, any other window is closed. Each is named in
+    ''' the result: a message box by its text, any other window by its title.
     ''' </summary>
-    Public Function AnswerDialogs(oAction As Action) As List(Of String)
+    Public Function AnswerDialogs(oAction As Action, Optional sFileToOpen As String = Nothing) As List(Of String)
         Dim lstSeen As New List(Of String)
+        Dim lstAnswered As New List(Of Form)
         Using tmr As New Timer() With {.Interval = 50}
             AddHandler tmr.Tick,
                 Sub()
-                    For Each frm As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                    For Each frm As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso Not lstAnswered.Contains(f)).ToList()
+                        lstAnswered.Add(frm)
                         Dim oText As FieldInfo = frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                        lstSeen.Add(If(oText Is Nothing, frm.Name, CStr(oText.GetValue(frm))))
-                        frm.Close()
+                        lstSeen.Add(If(oText Is Nothing, frm.Text, CStr(oText.GetValue(frm))))
+                        Dim oOpen As Button = AllControls(frm).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Open")
+                        If sFileToOpen IsNot Nothing AndAlso oOpen IsNot Nothing Then
+                            AllControls(frm).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = sFileToOpen
+                            oOpen.PerformClick()
+                        Else
+                            frm.Close()
+                        End If
                     Next
                 End Sub
             tmr.Start()
             oAction()
         End Using
         Return lstSeen
+    End Function
+
+    Private Function AllControls(oParent As Control) As IEnumerable(Of Control)
+        Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function
 
 End Module
