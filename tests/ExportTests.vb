@@ -1,7 +1,8 @@
 ''' <summary>Manual File Test, Force onCourt, local JSON copy and settings saves: the export path.</summary>
 Public Class ExportTests
 
-    Private ReadOnly sJSON As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BoxScore.json"))
+    Private ReadOnly sJSONFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BoxScore.json")
+    Private ReadOnly sJSON As String = File.ReadAllText(sJSONFile)
     Private ReadOnly sExportFolder As String
 
     Public Sub New()
@@ -25,9 +26,8 @@ Public Class ExportTests
     Public Sub ManualFileTest_ExportsTranslatedXmlOncePerChange()
         Dim frm As frmMain = NewForm()
         Dim sExport As String = Path.Combine(sExportFolder, "BoxScore_Export.xml")
-        Dim sFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BoxScore.json")
-        Assert.Equal({"Open BoxScore JSON sample"}, AnswerDialogs(Sub() CallPrivate(frm, "btnManualLoadTest_Click", frm.btnManualLoadTest, EventArgs.Empty), sFile))
-        Assert.Contains("Manual file test: " & sFile, LogText(frm))
+        Assert.Equal({"Open BoxScore JSON sample"}, AnswerDialogs(Sub() CallPrivate(frm, "btnManualLoadTest_Click", frm.btnManualLoadTest, EventArgs.Empty), sJSONFile))
+        Assert.Contains("Manual file test: " & sJSONFile, LogText(frm))
 
         Dim oDoc As New Xml.XmlDocument()
         oDoc.Load(sExport)
