@@ -302,8 +302,8 @@ Public Class diaSettings
         ' Empty when no league is selected. The Game ID alone is accepted.
         Settings.LeagueCode = CurrentLeagueCode()
         Settings.LeagueName = CurrentLeagueName()
-        Settings.GameId = sGameId
         Settings.GameDescription = FindGameDescription(sGameId)
+        Settings.GameId = sGameId
         ' CInt cannot overflow here because the control limits the value to 1..3600.
         Settings.PollIntervalSeconds = CInt(nudPollInterval.Value)
         Settings.ExportFolder = txtExportFolder.Text.Trim

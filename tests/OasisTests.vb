@@ -102,6 +102,16 @@ Public Class OasisTests
         Assert.Equal({"NBL", "National Basketball League", "1003", dia.lstGames.Items(1).ToString(), "3600"},
                      {oSettings.LeagueCode, oSettings.LeagueName, oSettings.GameId, oSettings.GameDescription, oSettings.PollIntervalSeconds.ToString()})
         Assert.Equal(dia.API.AuthToken, oSettings.AuthToken)
+
+        ' Opened again, games not loaded: the unchanged Game ID keeps its description, a typed one is manual.
+        Dim sDescription As String = oSettings.GameDescription
+        For Each sGameId As String In {"1003", "9999"}
+            dia = New diaSettings With {.Settings = oSettings, .API = New clsOasisAPI}
+            CallPrivate(dia, "diaSettings_Load", dia, EventArgs.Empty)
+            dia.txtGameId.Text = sGameId
+            Assert.Empty(Click(dia, "OK_Button_Click"))
+            Assert.Equal(If(sGameId = "1003", sDescription, "[9999] (manual entry)"), oSettings.GameDescription)
+        Next
     End Sub
 
     <Fact>
