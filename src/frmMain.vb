@@ -995,13 +995,15 @@ Public Class frmMain
 
     ''' <summary>
     ''' Numeric text is rounded to at most two decimals with trailing zeros dropped. For example,
-    ''' "45.4545" becomes "45.45" and "50.0" becomes "50". IsNumeric, CDbl and ToString use the
-    ''' current culture. Non-numeric text, including Nothing, passes through unchanged.
+    ''' "45.4545" becomes "45.45" and "50.0" becomes "50". The text is read and written with a point
+    ''' as the decimal separator, whatever the culture. Non-numeric text, including Nothing, passes
+    ''' through unchanged.
     ''' </summary>
     Private Function TrimDecimals(sValue As String) As String
         Dim result As String = sValue
-        If IsNumeric(result) Then
-            result = CDbl(result).ToString("0.##")
+        Dim dValue As Double
+        If Double.TryParse(result, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.InvariantCulture, dValue) Then
+            result = dValue.ToString("0.##", CultureInfo.InvariantCulture)
         End If
         Return result
     End Function
@@ -1012,8 +1014,9 @@ Public Class frmMain
     ''' </summary>
     Private Function RemoveDecimals(sValue As String) As String
         Dim result As String = sValue
-        If IsNumeric(result) Then
-            result = CInt(CDbl(result)).ToString()
+        Dim dValue As Double
+        If Double.TryParse(result, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.InvariantCulture, dValue) Then
+            result = CInt(dValue).ToString()
         End If
         Return result
     End Function
