@@ -351,6 +351,7 @@ Public Class frmMain
                 srFILE.Close()
                 srFILE.Dispose()
             Catch ex As Exception
+                If Not srFILE Is Nothing Then srFILE.Dispose()
                 If Not ex.Message Is Nothing Then
                     LOG("Error Deserializing Settings: " & ex.Message.ToString, True)
                 Else
