@@ -300,8 +300,8 @@ Public Class clsOasisAPI
         Dim sRoute As String = "/Leagues/" & sLeagueCode.Trim() & "/games?Limit=" & iLimit.ToString()
 
         ' Dates are sent as yyyy-MM-dd, and either bound may be left out.
-        If Not dFrom Is Nothing Then sRoute &= "&FromDate=" & dFrom.Value.ToString("yyyy-MM-dd")
-        If Not dTo Is Nothing Then sRoute &= "&ToDate=" & dTo.Value.ToString("yyyy-MM-dd")
+        If Not dFrom Is Nothing Then sRoute &= "&FromDate=" & dFrom.Value.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
+        If Not dTo Is Nothing Then sRoute &= "&ToDate=" & dTo.Value.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
 
         Return Me.GetJSON(sRoute, sJSON)
 
