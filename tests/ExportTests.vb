@@ -63,13 +63,7 @@ Public Class ExportTests
         Assert.Equal("23", Player(oDoc, "Alex Carter")("playerStats_Points").InnerText)
 
         ' Under a comma-decimal culture the point-decimal stats still export as the same numbers.
-        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            Assert.True(Parse(frm, sJSON.Replace("""points"": 21", """points"": 25")))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = oCulture
-        End Try
+        InCulture("de-DE", Sub() Assert.True(Parse(frm, sJSON.Replace("""points"": 21", """points"": 25"))))
         oDoc.Load(sExport)
         Assert.Equal({"45.45", "8"}, {Player(oDoc, "Alex Carter")("playerStats_FGP").InnerText, Player(oDoc, "Alex Carter")("playerStats_plusMinusPoints").InnerText})
         Assert.Empty(Directory.GetFiles(sExportFolder, "*.tmp"))

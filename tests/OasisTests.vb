@@ -46,13 +46,7 @@ Public Class OasisTests
         Assert.True(oAPI.GetGames("NBL", New Date(2026, 12, 15), New Date(2026, 12, 15), 0, sJSON))
         Assert.Equal({"1002", "1003"}, JsonConvert.DeserializeObject(Of clsSchedule_Oasis.Root)(sJSON).data.Select(Function(g) g.gameId))
         ' A culture with another calendar still asks for the same dates.
-        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("th-TH")
-        Try
-            Assert.True(oAPI.GetGames("NBL", New Date(2026, 12, 15), New Date(2026, 12, 15), 0, sJSON))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = oCulture
-        End Try
+        InCulture("th-TH", Sub() Assert.True(oAPI.GetGames("NBL", New Date(2026, 12, 15), New Date(2026, 12, 15), 0, sJSON)))
         Assert.Equal({"1002", "1003"}, JsonConvert.DeserializeObject(Of clsSchedule_Oasis.Root)(sJSON).data.Select(Function(g) g.gameId))
 
         Assert.True(oAPI.GetBoxScore("1002", sJSON))

@@ -51,6 +51,17 @@ Public Module TestSupport
         Return oTarget.GetType().GetField(sName, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oTarget)
     End Function
 
+    ''' <summary>Runs an action under the culture sCulture, then puts the thread's own culture back.</summary>
+    Public Sub InCulture(sCulture As String, oAction As Action)
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(sCulture)
+        Try
+            oAction()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
+    End Sub
+
     ''' <summary>
     ''' A new frmMain with what its Load runs after the warranty check. The check itself is never
     ''' passed: the form is not shown, so Load does not run.
