@@ -332,7 +332,7 @@ Public Class frmMain
 
     Public Function ReadGlobProgramSettings() As Boolean
 
-        Dim iProgramSettings As New clsProgramSettings()
+        Dim oProgramSettings As New clsProgramSettings()
         Dim srFILE As StreamReader = Nothing
         Dim sPathSettings As String = DefaultDataFolder()
 
@@ -342,18 +342,18 @@ Public Class frmMain
         If File.Exists(sPathSettings) Then
 
             Try
-                Dim funserlasingle As New XmlSerializer(iProgramSettings.GetType)
+                Dim xmlSER As New XmlSerializer(oProgramSettings.GetType)
                 srFILE = New StreamReader(sPathSettings)
-                iProgramSettings = CType(funserlasingle.Deserialize(srFILE), clsProgramSettings)
+                oProgramSettings = CType(xmlSER.Deserialize(srFILE), clsProgramSettings)
                 ' If deserialization yields Nothing, the defaults already in glob_ProgramSettings
                 ' are kept.
-                If Not iProgramSettings Is Nothing Then glob_ProgramSettings = iProgramSettings
+                If Not oProgramSettings Is Nothing Then glob_ProgramSettings = oProgramSettings
                 srFILE.Close()
                 srFILE.Dispose()
             Catch ex As Exception
                 If Not srFILE Is Nothing Then srFILE.Dispose()
                 If Not ex.Message Is Nothing Then
-                    LOG("Error Deserializing Settings: " & ex.Message.ToString, True)
+                    LOG("Error Deserializing Settings: " & ex.Message, True)
                 Else
                     LOG("Error Deserializing Settings: ", True)
                 End If
