@@ -732,15 +732,15 @@ Public Class frmMain
             Return False
         End If
 
-        Dim capObj As New Export_Oasis_xml()
+        Dim exportXML As New Export_Oasis_xml()
 
-        If Not TranslateOasisToXML(boxScore, capObj) Then
+        If Not TranslateOasisToXML(boxScore, exportXML) Then
             LOG("ExportClassToXML: Could not translate BoxScore to XML", True)
             Return False
         End If
 
         Dim sPath As String = ExportFilePath()
-        If Not SerializeXmlData(sPath, capObj) Then
+        If Not SerializeXmlData(sPath, exportXML) Then
             LOG("ExportClassToXML: Failed to serialize XML", True)
             Return False
         End If
