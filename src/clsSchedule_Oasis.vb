@@ -54,8 +54,8 @@ Public Class clsSchedule_Oasis
             Dim gt As String = ""
             ' A missing team shows "?". A Nothing city or name concatenates as empty, and Trim
             ' drops the leftover space.
-            If homeTeam IsNot Nothing Then homeName = ((homeTeam.teamCity & " ") & homeTeam.teamName).Trim()
-            If awayTeam IsNot Nothing Then awayName = ((awayTeam.teamCity & " ") & awayTeam.teamName).Trim()
+            If homeTeam IsNot Nothing Then homeName = (homeTeam.teamCity & " " & homeTeam.teamName).Trim()
+            If awayTeam IsNot Nothing Then awayName = (awayTeam.teamCity & " " & awayTeam.teamName).Trim()
             ' The colon keeps the length check inside the same Then clause, so it runs only for a
             ' non-empty time. Example: "2024-01-05T19:30:00" becomes "2024-01-05 19:30", cut to 16
             ' characters.
